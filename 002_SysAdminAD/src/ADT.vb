@@ -17,7 +17,7 @@ Public Class ADT(Of T As {New})
         Return _configuration.Load
     End Function
 
-    Public Shared Function ListAll(objectClass As String, objectCategory As String, PropertySort As String) As List(Of T)
+    Public Shared Function ListAll(Optional objectClass As String = Nothing, Optional objectCategory As String = Nothing, Optional PropertySort As String = Nothing) As List(Of T)
         Return List(objectClass, objectCategory, PropertySort, System.DirectoryServices.SearchScope.Subtree)
     End Function
 
@@ -68,11 +68,14 @@ Public Class ADT(Of T As {New})
                     ' attribute, propertyName stays empty.
                     attrs = Attribute.GetCustomAttributes(prop)
                     For i As Integer = 0 To attrs.Length - 1
-                        If attrs(i).[GetType]().ToString() = "SysAdmin.AD.ADAttribute" Then
+                        If attrs(i).[GetType]().ToString() = "SysAdmin.Types.ADAttribute" Then
                             propertyName = attrs(i).Name
                             Exit For
                         End If
                     Next i
+
+                    ' Untagged properties are skipped, so they keep the values T's constructor gave them.
+                    If propertyName = String.Empty Then Continue For
 
                     ' "guid" and "path" are matched case-insensitively and read from the entry
                     ' itself. Every other name is read through AD.GetProperty.
@@ -126,11 +129,13 @@ Public Class ADT(Of T As {New})
 
                     attrs = Attribute.GetCustomAttributes(prop)
                     For i As Integer = 0 To attrs.Length - 1
-                        If attrs(i).[GetType]().ToString() = "SysAdmin.AD.ADAttribute" Then
+                        If attrs(i).[GetType]().ToString() = "SysAdmin.Types.ADAttribute" Then
                             propertyName = attrs(i).Name
                             Exit For
                         End If
                     Next i
+
+                    If propertyName = String.Empty Then Continue For
 
                     Select Case propertyName.ToLower
 
@@ -170,7 +175,7 @@ Public Class ADT(Of T As {New})
 
             attrs = Attribute.GetCustomAttributes(prop)
             For i As Integer = 0 To attrs.Length - 1
-                If attrs(i).[GetType]().ToString() = "SysAdmin.AD.ADAttribute" Then
+                If attrs(i).[GetType]().ToString() = "SysAdmin.Types.ADAttribute" Then
                     propertyName = attrs(i).Name
                     Exit For
                 End If
@@ -266,11 +271,13 @@ Public Class ADT(Of T As {New})
 
                     attrs = Attribute.GetCustomAttributes(prop)
                     For i As Integer = 0 To attrs.Length - 1
-                        If attrs(i).[GetType]().ToString() = "SysAdmin.AD.ADAttribute" Then
+                        If attrs(i).[GetType]().ToString() = "SysAdmin.Types.ADAttribute" Then
                             propertyName = attrs(i).Name
                             Exit For
                         End If
                     Next i
+
+                    If propertyName = String.Empty Then Continue For
 
                     Select Case propertyName.ToLower
 
