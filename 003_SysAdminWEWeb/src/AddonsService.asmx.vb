@@ -179,7 +179,7 @@ Public Class AddonsService
         End Select
         'Load addons LIST from remote Web-site
         Dim pXDocumentAddons As New XDocument
-        pXDocumentAddons = XDocument.Load("http://addons.example/addons/" & FileName)
+        pXDocumentAddons = XDocument.Load(System.Configuration.ConfigurationManager.AppSettings("AddonGallery") & FileName)
         Return pXDocumentAddons.ToString
     End Function
 
@@ -196,7 +196,7 @@ Public Class AddonsService
             'Deploy
             pDirectoryInfo.Create()
             'Download addon zip file
-            My.Computer.Network.DownloadFile("http://addons.example/addons/" & Addon.Assembly & ".zip", ClientBinPath(Addon.Assembly & ".zip"))
+            My.Computer.Network.DownloadFile(System.Configuration.ConfigurationManager.AppSettings("AddonGallery") & Addon.Assembly & ".zip", ClientBinPath(Addon.Assembly & ".zip"))
             Dim pFileInfo As New System.IO.FileInfo(ClientBinPath(Addon.Assembly & ".zip"))
             'Load ZIP 
             Using pZipFile As ZipFile = ZipFile.Read(pFileInfo.FullName)

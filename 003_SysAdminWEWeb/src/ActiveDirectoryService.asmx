@@ -1,0 +1,1 @@
+<%@ WebService Language="VB" CodeBehind="ActiveDirectoryService.asmx.vb" Class="SysAdminWE.Web.ActiveDirectoryService" %>

@@ -1,0 +1,1 @@
+<%@ WebService Language="VB" CodeBehind="AddonsService.asmx.vb" Class="SysAdminWE.Web.AddonsService" %>

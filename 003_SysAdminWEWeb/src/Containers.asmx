@@ -1,0 +1,1 @@
+<%@ WebService Language="VB" CodeBehind="Containers.asmx.vb" Class="SysAdminWE.Web.ContainersService" %>

@@ -1,0 +1,1 @@
+<%@ WebService Language="VB" CodeBehind="Groups.asmx.vb" Class="SysAdminWE.Web.GroupsService" %>

@@ -1,0 +1,1 @@
+<%@ WebService Language="VB" CodeBehind="Others.asmx.vb" Class="SysAdminWE.Web.ComputersService" %>

@@ -1,0 +1,1 @@
+<%@ WebService Language="VB" CodeBehind="Statistics.asmx.vb" Class="SysAdminWE.Web.StatisticsService" %>

@@ -1,0 +1,1 @@
+<%@ WebService Language="VB" CodeBehind="Users.asmx.vb" Class="SysAdminWE.Web.UsersService" %>

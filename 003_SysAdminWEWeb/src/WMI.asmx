@@ -1,0 +1,1 @@
+<%@ WebService Language="VB" CodeBehind="WMI.asmx.vb" Class="SysAdminWE.Web.WMI" %>
