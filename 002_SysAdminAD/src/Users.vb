@@ -15,7 +15,7 @@ Public Class Users
 
         ' Nothing also compares equal to "" here, so both list users with no manager attribute.
         If Manager = "" Then
-            strValue = "(&(objectCategory=user)(objectClass=user)(!manager=*))"
+            strValue = "(&(objectCategory=user)(objectClass=user)(!(manager=*)))"
         Else
             strValue = "(&(objectCategory=user)(objectClass=user)(manager=" & EscapeFilterValue(Manager.Replace("LDAP://", "")) & "))"
         End If

@@ -133,94 +133,68 @@ namespace System.DirectoryServices
         /// <summary>Reads the named attributes, constructed ones too, into the property cache.</summary>
         public void RefreshCache(string[] propertyNames)
         {
-            LdapConnection connection = Ldap.Connect();
-            try
+            LdapConnection connection = Ldap.Connection;
+            Dictionary<string, List<object>> read = Ldap.Attributes(connection.Read(DistinguishedName, propertyNames));
+            if (_cache == null || Array.IndexOf(propertyNames, "*") >= 0)
             {
-                Dictionary<string, List<object>> read = Ldap.Attributes(connection.Read(DistinguishedName, propertyNames));
-                if (_cache == null)
-                {
-                    _cache = new Dictionary<string, List<object>>(StringComparer.OrdinalIgnoreCase);
-                }
-                foreach (KeyValuePair<string, List<object>> pair in read)
-                {
-                    _cache[pair.Key] = pair.Value;
-                }
+                _cache = new Dictionary<string, List<object>>(StringComparer.OrdinalIgnoreCase);
             }
-            finally
+            foreach (string name in propertyNames)
             {
-                connection.Disconnect();
+                _cache.Remove(name);
+            }
+            foreach (KeyValuePair<string, List<object>> pair in read)
+            {
+                _cache[pair.Key] = pair.Value;
             }
         }
 
         /// <summary>Writes the pending changes, or adds the object when it is new.</summary>
         public void CommitChanges()
         {
-            LdapConnection connection = Ldap.Connect();
-            try
+            LdapConnection connection = Ldap.Connection;
+            if (_isNew)
             {
-                if (_isNew)
+                var attributes = new LdapAttributeSet();
+                attributes.Add(new LdapAttribute("objectClass", _schemaClassName));
+                foreach (LdapModification change in Changes)
                 {
-                    var attributes = new LdapAttributeSet();
-                    attributes.Add(new LdapAttribute("objectClass", _schemaClassName));
-                    foreach (LdapModification change in Changes)
+                    if (change.Attribute.size() > 0)
                     {
-                        if (change.Attribute.size() > 0)
-                        {
-                            attributes.Add(change.Attribute);
-                        }
+                        attributes.Add(change.Attribute);
                     }
-                    connection.Add(new LdapEntry(DistinguishedName, attributes));
-                    _isNew = false;
                 }
-                else if (Changes.Count > 0)
-                {
-                    connection.Modify(DistinguishedName, Changes.ToArray());
-                }
-                Changes.Clear();
-                _cache = null;
-                _properties = null;
+                connection.Add(new LdapEntry(DistinguishedName, attributes));
+                _isNew = false;
             }
-            finally
+            else if (Changes.Count > 0)
             {
-                connection.Disconnect();
+                connection.Modify(DistinguishedName, Changes.ToArray());
             }
+            Changes.Clear();
+            _cache = null;
+            _properties = null;
         }
 
         /// <summary>Deletes the object and everything under it.</summary>
         public void DeleteTree()
         {
-            LdapConnection connection = Ldap.Connect();
-            try
-            {
-                Delete(connection, DistinguishedName);
-            }
-            finally
-            {
-                connection.Disconnect();
-            }
+            Delete(DistinguishedName);
         }
 
-        private static void Delete(LdapConnection connection, string dn)
+        private static void Delete(string dn)
         {
             foreach (LdapEntry child in Ldap.Search(dn, LdapConnection.SCOPE_ONE, "(objectClass=*)", new[] { LdapConnection.NO_ATTRS }))
             {
-                Delete(connection, child.DN);
+                Delete(child.DN);
             }
-            connection.Delete(dn);
+            Ldap.Connection.Delete(dn);
         }
 
         public void MoveTo(DirectoryEntry newParent)
         {
-            LdapConnection connection = Ldap.Connect();
-            try
-            {
-                connection.Rename(DistinguishedName, Rdn(DistinguishedName, true), newParent.DistinguishedName, true);
-                _dn = Rdn(DistinguishedName, true) + "," + newParent.DistinguishedName;
-            }
-            finally
-            {
-                connection.Disconnect();
-            }
+            Ldap.Connection.Rename(DistinguishedName, Rdn(DistinguishedName, true), newParent.DistinguishedName, true);
+            _dn = Rdn(DistinguishedName, true) + "," + newParent.DistinguishedName;
         }
 
         /// <summary>The ADSI method of a user object; of these, SetPassword alone is called.</summary>
@@ -231,16 +205,8 @@ namespace System.DirectoryServices
                 throw new NotSupportedException("The method " + methodName + " is not supported.");
             }
             byte[] password = Encoding.Unicode.GetBytes("\"" + Convert.ToString(args[0]) + "\"");
-            LdapConnection connection = Ldap.Connect();
-            try
-            {
-                connection.Modify(DistinguishedName, new LdapModification(LdapModification.REPLACE,
-                    Ldap.Attribute("unicodePwd", new object[] { password })));
-            }
-            finally
-            {
-                connection.Disconnect();
-            }
+            Ldap.Connection.Modify(DistinguishedName, new LdapModification(LdapModification.REPLACE,
+                Ldap.Attribute("unicodePwd", new object[] { password })));
             return null;
         }
 

@@ -20,15 +20,30 @@ namespace System.DirectoryServices
             return string.IsNullOrEmpty(value) ? fallback : value;
         }
 
-        /// <summary>A new connection, bound with the configured account; the caller disconnects it.</summary>
-        public static LdapConnection Connect()
+        private static LdapConnection _connection;
+
+        /// <summary>
+        /// The connection, bound with the configured account. It is shared by every caller, and
+        /// made again when it has dropped.
+        /// </summary>
+        public static LdapConnection Connection
         {
-            var connection = new LdapConnection();
-            connection.Connect(Setting("SYSADMIN_LDAP_SERVER", "localhost"),
-                int.Parse(Setting("SYSADMIN_LDAP_PORT", "389"), CultureInfo.InvariantCulture));
-            connection.Bind(LdapConnection.Ldap_V3, Setting("SYSADMIN_LDAP_USER", "Administrator@EXAMPLE.LOCAL"),
-                Setting("SYSADMIN_LDAP_PASSWORD", "Adm1n!Passw0rd"));
-            return connection;
+            get
+            {
+                lock (Gate)
+                {
+                    if (_connection == null || !_connection.Connected)
+                    {
+                        var connection = new LdapConnection();
+                        connection.Connect(Setting("SYSADMIN_LDAP_SERVER", "localhost"),
+                            int.Parse(Setting("SYSADMIN_LDAP_PORT", "389"), CultureInfo.InvariantCulture));
+                        connection.Bind(LdapConnection.Ldap_V3, Setting("SYSADMIN_LDAP_USER", "Administrator@EXAMPLE.LOCAL"),
+                            Setting("SYSADMIN_LDAP_PASSWORD", "Adm1n!Passw0rd"));
+                        _connection = connection;
+                    }
+                    return _connection;
+                }
+            }
         }
 
         public static string DefaultNamingContext
@@ -48,15 +63,7 @@ namespace System.DirectoryServices
 
         private static string ReadRootDse(string name)
         {
-            LdapConnection connection = Connect();
-            try
-            {
-                return connection.Read("", new[] { name }).getAttribute(name).StringValue;
-            }
-            finally
-            {
-                connection.Disconnect();
-            }
+            return Connection.Read("", new[] { name }).getAttribute(name).StringValue;
         }
 
         /// <summary>
@@ -66,27 +73,19 @@ namespace System.DirectoryServices
         public static List<LdapEntry> Search(string baseDn, int scope, string filter, string[] attributes)
         {
             var result = new List<LdapEntry>();
-            LdapConnection connection = Connect();
-            try
+            var constraints = new LdapSearchConstraints();
+            constraints.ReferralFollowing = false;
+            constraints.MaxResults = 0;
+            LdapSearchResults found = Connection.Search(baseDn, scope, filter, attributes, false, constraints);
+            while (found.hasMore())
             {
-                var constraints = new LdapSearchConstraints();
-                constraints.ReferralFollowing = false;
-                constraints.MaxResults = 0;
-                LdapSearchResults found = connection.Search(baseDn, scope, filter, attributes, false, constraints);
-                while (found.hasMore())
+                try
                 {
-                    try
-                    {
-                        result.Add(found.next());
-                    }
-                    catch (LdapReferralException)
-                    {
-                    }
+                    result.Add(found.next());
                 }
-            }
-            finally
-            {
-                connection.Disconnect();
+                catch (LdapReferralException)
+                {
+                }
             }
             return result;
         }
@@ -127,7 +126,9 @@ namespace System.DirectoryServices
             {
                 foreach (sbyte[] value in attribute.ByteValueArray)
                 {
-                    values.Add((byte[])(Array)value);
+                    var bytes = new byte[value.Length];
+                    Buffer.BlockCopy(value, 0, bytes, 0, value.Length);
+                    values.Add(bytes);
                 }
                 return values;
             }
@@ -169,7 +170,9 @@ namespace System.DirectoryServices
                 byte[] bytes = value as byte[];
                 if (bytes != null)
                 {
-                    attribute.addValue((sbyte[])(Array)bytes);
+                    var signed = new sbyte[bytes.Length];
+                    Buffer.BlockCopy(bytes, 0, signed, 0, bytes.Length);
+                    attribute.addValue(signed);
                 }
                 else if (value is bool)
                 {

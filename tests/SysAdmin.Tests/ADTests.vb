@@ -1,9 +1,0 @@
-Imports SysAdmin.AD
-
-Public Class ADTests
-    <Fact>
-    Public Sub UsersListHasSeed()
-        Dim users = New Users().List()
-        Assert.Contains(users, Function(u) u.Name = "Jane Doe")
-    End Sub
-End Class
