@@ -22,11 +22,7 @@ Public Class AD
     ''' List(Of String) when it has several.
     ''' </summary>
     Public Shared Function GetProperty(Result As SearchResult, Name As String) As Object
-        Dim values As New List(Of Object)
-        For Each value In Result.Properties(Name)
-            values.Add(value)
-        Next
-        Return GetProperty(values)
+        Return GetProperty(Result.Properties(Name))
     End Function
 
     ''' <summary>
@@ -35,25 +31,18 @@ Public Class AD
     ''' </summary>
     Public Shared Function GetProperty(Entry As DirectoryEntry, Name As String) As Object
         Entry.RefreshCache(New String() {Name})
-        Dim values As New List(Of Object)
-        For Each value In Entry.Properties(Name)
-            values.Add(value)
-        Next
-        Return GetProperty(values)
+        Return GetProperty(Entry.Properties(Name))
     End Function
 
-    Private Shared Function GetProperty(values As List(Of Object)) As Object
-        Select Case values.Count
+    Private Shared Function GetProperty(Values As IEnumerable) As Object
+        Dim found As List(Of Object) = Values.Cast(Of Object).ToList
+        Select Case found.Count
             Case 0
                 Return Nothing
             Case 1
-                Return values(0)
+                Return found(0)
             Case Else
-                Dim result As New List(Of String)
-                For Each value In values
-                    result.Add(CStr(value))
-                Next
-                Return result
+                Return found.Select(Function(value) CStr(value)).ToList
         End Select
     End Function
 

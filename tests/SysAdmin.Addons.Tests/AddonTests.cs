@@ -1,3 +1,4 @@
+using System;
 using System.Collections.Generic;
 using SysAdmin.Types;
 using Xunit;
@@ -15,12 +16,16 @@ namespace SysAdmin.Addons.Tests
         public void FacadeRaisesBusyAndConfigEvents()
         {
             var addon = new Addon();
-            addon.AddonLoadBegin("Loading");
-            addon.AddonLoadCompleted();
-            addon.GetConfigAsync();
-            addon.GetConfigCompletedAsync("<cfg/>");
-            addon.SetConfigAsync("<cfg/>");
-            addon.SetConfigCompletedAsync();
+            Action raise = () =>
+            {
+                addon.AddonLoadBegin("Loading");
+                addon.AddonLoadCompleted();
+                addon.GetConfigAsync();
+                addon.GetConfigCompletedAsync("<a/>");
+                addon.SetConfigAsync("<b/>");
+                addon.SetConfigCompletedAsync();
+            };
+            raise();
 
             var seen = new List<string>();
             addon.ShowAddonBusy += title => seen.Add("show " + title);
@@ -30,12 +35,7 @@ namespace SysAdmin.Addons.Tests
             addon.SetConfig += cfg => seen.Add("set " + cfg);
             addon.SetConfigCompleted += () => seen.Add("saved");
 
-            addon.AddonLoadBegin("Loading");
-            addon.AddonLoadCompleted();
-            addon.GetConfigAsync();
-            addon.GetConfigCompletedAsync("<a/>");
-            addon.SetConfigAsync("<b/>");
-            addon.SetConfigCompletedAsync();
+            raise();
 
             Assert.Equal(new[] { "show Loading", "hide", "get", "got <a/>", "set <b/>", "saved" }, seen);
         }
@@ -47,18 +47,22 @@ namespace SysAdmin.Addons.Tests
             var list = new List<ComputersListItem>();
             var props = new ComputerProperties();
             var item = new ListItem();
-            hub.GetComputersAsync("v", "s");
-            hub.GetComputersCompletedAsync(list);
-            hub.GetComputerPropertiesAsync("g");
-            hub.GetComputerPropertiesCompletedAsync(props);
-            hub.SetComputerPropertiesAsync("g", props);
-            hub.SetComputerPropertiesCompletedAsync();
-            hub.DeleteComputerAsync("g");
-            hub.DeleteComputerCompletedAsync();
-            hub.IsOnlineAsync("pc");
-            hub.IsOnlineCompletedAsync(item);
-            hub.GetComputersCountAsync("n", "v");
-            hub.GetComputersCountCompletedAsync(item);
+            Action raise = () =>
+            {
+                hub.GetComputersAsync("v", "s");
+                hub.GetComputersCompletedAsync(list);
+                hub.GetComputerPropertiesAsync("g");
+                hub.GetComputerPropertiesCompletedAsync(props);
+                hub.SetComputerPropertiesAsync("g", props);
+                hub.SetComputerPropertiesCompletedAsync();
+                hub.DeleteComputerAsync("g");
+                hub.DeleteComputerCompletedAsync();
+                hub.IsOnlineAsync("pc");
+                hub.IsOnlineCompletedAsync(item);
+                hub.GetComputersCountAsync("n", "v");
+                hub.GetComputersCountCompletedAsync(item);
+            };
+            raise();
 
             var seen = new List<object>();
             hub.GetComputers += (v, s) => seen.Add(v + s);
@@ -74,18 +78,7 @@ namespace SysAdmin.Addons.Tests
             hub.GetComputersCount += (n, v) => seen.Add("count " + n + v);
             hub.GetComputersCountCompleted += i => seen.Add("counted " + (i == item));
 
-            hub.GetComputersAsync("v", "s");
-            hub.GetComputersCompletedAsync(list);
-            hub.GetComputerPropertiesAsync("g");
-            hub.GetComputerPropertiesCompletedAsync(props);
-            hub.SetComputerPropertiesAsync("g", props);
-            hub.SetComputerPropertiesCompletedAsync();
-            hub.DeleteComputerAsync("g");
-            hub.DeleteComputerCompletedAsync();
-            hub.IsOnlineAsync("pc");
-            hub.IsOnlineCompletedAsync(item);
-            hub.GetComputersCountAsync("n", "v");
-            hub.GetComputersCountCompletedAsync(item);
+            raise();
 
             Assert.Equal(new object[] { "vs", list, "props g", props, "set gTrue", "set", "delete g", "deleted", "online pc", item, "count nv", "counted True" }, seen);
         }
@@ -96,18 +89,22 @@ namespace SysAdmin.Addons.Tests
             var hub = new Users();
             var list = new List<UsersListItem>();
             var props = new UserProperties();
-            hub.GetUsersAsync("v", "s");
-            hub.GetUsersCompletedAsync(list);
-            hub.GetUserPropertiesAsync("g");
-            hub.GetUserPropertiesCompletedAsync(props);
-            hub.SetUserPropertiesAsync("g", props);
-            hub.SetUserPropertiesCompletedAsync();
-            hub.CreateUserAsync("p", props, "pw");
-            hub.CreateUserCompletedAsync(Users.CreateUserErrors.PasswordBad);
-            hub.DeleteUserAsync("g");
-            hub.DeleteUserCompletedAsync();
-            hub.GetUsersCountAsync("v");
-            hub.GetUsersCountCompletedAsync(3);
+            Action raise = () =>
+            {
+                hub.GetUsersAsync("v", "s");
+                hub.GetUsersCompletedAsync(list);
+                hub.GetUserPropertiesAsync("g");
+                hub.GetUserPropertiesCompletedAsync(props);
+                hub.SetUserPropertiesAsync("g", props);
+                hub.SetUserPropertiesCompletedAsync();
+                hub.CreateUserAsync("p", props, "pw");
+                hub.CreateUserCompletedAsync(Users.CreateUserErrors.PasswordBad);
+                hub.DeleteUserAsync("g");
+                hub.DeleteUserCompletedAsync();
+                hub.GetUsersCountAsync("v");
+                hub.GetUsersCountCompletedAsync(3);
+            };
+            raise();
 
             var seen = new List<object>();
             hub.GetUsers += (v, s) => seen.Add(v + s);
@@ -123,18 +120,7 @@ namespace SysAdmin.Addons.Tests
             hub.GetUsersCount += v => seen.Add("count " + v);
             hub.GetUsersCountCompleted += i => seen.Add(i);
 
-            hub.GetUsersAsync("v", "s");
-            hub.GetUsersCompletedAsync(list);
-            hub.GetUserPropertiesAsync("g");
-            hub.GetUserPropertiesCompletedAsync(props);
-            hub.SetUserPropertiesAsync("g", props);
-            hub.SetUserPropertiesCompletedAsync();
-            hub.CreateUserAsync("p", props, "pw");
-            hub.CreateUserCompletedAsync(Users.CreateUserErrors.PasswordBad);
-            hub.DeleteUserAsync("g");
-            hub.DeleteUserCompletedAsync();
-            hub.GetUsersCountAsync("v");
-            hub.GetUsersCountCompletedAsync(3);
+            raise();
 
             Assert.Equal(new object[] { "vs", list, "props g", props, "set gTrue", "set", "create pTruepw", Users.CreateUserErrors.PasswordBad, "delete g", "deleted", "count v", 3 }, seen);
         }
@@ -145,16 +131,20 @@ namespace SysAdmin.Addons.Tests
             var hub = new Groups();
             var list = new List<GroupsListItem>();
             var props = new GroupProperties();
-            hub.GetGroupsAsync("v", "s");
-            hub.GetGroupsCompletedAsync(list);
-            hub.GetGroupPropertiesAsync("g");
-            hub.GetGroupPropertiesCompletedAsync(props);
-            hub.SetGroupPropertiesAsync("g", props);
-            hub.SetGroupPropertiesCompletedAsync();
-            hub.DeleteGroupAsync("g");
-            hub.DeleteGroupCompletedAsync();
-            hub.GetGroupsCountAsync("v");
-            hub.GetGroupsCountCompletedAsync(2);
+            Action raise = () =>
+            {
+                hub.GetGroupsAsync("v", "s");
+                hub.GetGroupsCompletedAsync(list);
+                hub.GetGroupPropertiesAsync("g");
+                hub.GetGroupPropertiesCompletedAsync(props);
+                hub.SetGroupPropertiesAsync("g", props);
+                hub.SetGroupPropertiesCompletedAsync();
+                hub.DeleteGroupAsync("g");
+                hub.DeleteGroupCompletedAsync();
+                hub.GetGroupsCountAsync("v");
+                hub.GetGroupsCountCompletedAsync(2);
+            };
+            raise();
 
             var seen = new List<object>();
             hub.GetGroups += (v, s) => seen.Add(v + s);
@@ -168,16 +158,7 @@ namespace SysAdmin.Addons.Tests
             hub.GetGroupsCount += v => seen.Add("count " + v);
             hub.GetGroupsCountCompleted += i => seen.Add(i);
 
-            hub.GetGroupsAsync("v", "s");
-            hub.GetGroupsCompletedAsync(list);
-            hub.GetGroupPropertiesAsync("g");
-            hub.GetGroupPropertiesCompletedAsync(props);
-            hub.SetGroupPropertiesAsync("g", props);
-            hub.SetGroupPropertiesCompletedAsync();
-            hub.DeleteGroupAsync("g");
-            hub.DeleteGroupCompletedAsync();
-            hub.GetGroupsCountAsync("v");
-            hub.GetGroupsCountCompletedAsync(2);
+            raise();
 
             Assert.Equal(new object[] { "vs", list, "props g", props, "set gTrue", "set", "delete g", "deleted", "count v", 2 }, seen);
         }
@@ -188,10 +169,14 @@ namespace SysAdmin.Addons.Tests
             var containers = new Containers();
             var directory = new ActiveDirectory();
             var list = new List<ContainersListItem>();
-            containers.GetContainersAsync("LDAP://DC=example,DC=local");
-            containers.GetContainersCompletedAsync(list);
-            directory.GetManageNameAsync("CN=John Smith");
-            directory.GetManageNameCompletedAsync("John Smith");
+            Action raise = () =>
+            {
+                containers.GetContainersAsync("LDAP://DC=example,DC=local");
+                containers.GetContainersCompletedAsync(list);
+                directory.GetManageNameAsync("CN=John Smith");
+                directory.GetManageNameCompletedAsync("John Smith");
+            };
+            raise();
 
             var seen = new List<object>();
             containers.GetContainers += p => seen.Add(p);
@@ -199,10 +184,7 @@ namespace SysAdmin.Addons.Tests
             directory.GetManageName += p => seen.Add(p);
             directory.GetManageNameCompleted += n => seen.Add(n);
 
-            containers.GetContainersAsync("LDAP://DC=example,DC=local");
-            containers.GetContainersCompletedAsync(list);
-            directory.GetManageNameAsync("CN=John Smith");
-            directory.GetManageNameCompletedAsync("John Smith");
+            raise();
 
             Assert.Equal(new object[] { "LDAP://DC=example,DC=local", list, "CN=John Smith", "John Smith" }, seen);
         }
@@ -214,12 +196,16 @@ namespace SysAdmin.Addons.Tests
             var names = new List<string> { "Caption" };
             var items = new List<ListItem>();
             var devices = new List<List<ListItem>>();
-            hub.GetPropertiesAsync("pc", "SELECT * FROM Win32_OperatingSystem", names);
-            hub.GetPropertiesCompletedAsync(items);
-            hub.LoadValueAsync("pc", "Win32_Processor", "LoadPercentage");
-            hub.LoadValueCompletedAsync(42);
-            hub.GetHardwareAsync("pc", "Win32_LogicalDisk");
-            hub.GetHardwareCompletedAsync(devices);
+            Action raise = () =>
+            {
+                hub.GetPropertiesAsync("pc", "SELECT * FROM Win32_OperatingSystem", names);
+                hub.GetPropertiesCompletedAsync(items);
+                hub.LoadValueAsync("pc", "Win32_Processor", "LoadPercentage");
+                hub.LoadValueCompletedAsync(42);
+                hub.GetHardwareAsync("pc", "Win32_LogicalDisk");
+                hub.GetHardwareCompletedAsync(devices);
+            };
+            raise();
 
             var seen = new List<object>();
             hub.GetProperties += (c, q, p) => seen.Add(c + q + (p == names));
@@ -229,12 +215,7 @@ namespace SysAdmin.Addons.Tests
             hub.GetHardware += (c, d) => seen.Add(c + d);
             hub.GetHardwareCompleted += l => seen.Add(l);
 
-            hub.GetPropertiesAsync("pc", "SELECT * FROM Win32_OperatingSystem", names);
-            hub.GetPropertiesCompletedAsync(items);
-            hub.LoadValueAsync("pc", "Win32_Processor", "LoadPercentage");
-            hub.LoadValueCompletedAsync(42);
-            hub.GetHardwareAsync("pc", "Win32_LogicalDisk");
-            hub.GetHardwareCompletedAsync(devices);
+            raise();
 
             Assert.Equal(new object[] { "pcSELECT * FROM Win32_OperatingSystemTrue", items, "pcWin32_ProcessorLoadPercentage", 42L, "pcWin32_LogicalDisk", devices }, seen);
         }
