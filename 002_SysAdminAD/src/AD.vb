@@ -71,11 +71,11 @@ Public Class AD
     End Sub
 
     ''' <summary>
-    ''' Writes one attribute. Nothing or an empty string clears it.
+    ''' Writes one attribute. Nothing or an empty string clears it; an array writes all its values.
     ''' </summary>
     Public Shared Sub InvokeSet(Guid As String, Name As String, Value As Object)
         Dim entry As DirectoryEntry = GetDirectoryEntry(ConvertGuidToPath(Guid))
-        If IsNothing(Value) OrElse CStr(Value) = String.Empty Then
+        If IsNothing(Value) OrElse Value.Equals(String.Empty) Then
             entry.Properties(Name).Clear()
         Else
             entry.Properties(Name).Value = Value
@@ -87,26 +87,14 @@ Public Class AD
     ''' Replaces all values of one attribute with the list; an empty list clears it.
     ''' </summary>
     Public Shared Sub InvokeSetListString(Guid As String, Name As String, Value As List(Of String))
-        Dim entry As DirectoryEntry = GetDirectoryEntry(ConvertGuidToPath(Guid))
-        If IsNothing(Value) OrElse Value.Count = 0 Then
-            entry.Properties(Name).Clear()
-        Else
-            entry.Properties(Name).Value = Value.ToArray
-        End If
-        entry.CommitChanges()
+        InvokeSet(Guid, Name, If(IsNothing(Value), Nothing, Value.ToArray))
     End Sub
 
     ''' <summary>
     ''' Writes a binary attribute; Nothing clears it.
     ''' </summary>
     Public Shared Sub InvokeSetBytes(Guid As String, Name As String, Value As Byte())
-        Dim entry As DirectoryEntry = GetDirectoryEntry(ConvertGuidToPath(Guid))
-        If IsNothing(Value) Then
-            entry.Properties(Name).Clear()
-        Else
-            entry.Properties(Name).Value = Value
-        End If
-        entry.CommitChanges()
+        InvokeSet(Guid, Name, Value)
     End Sub
 
     ''' <summary>
