@@ -238,7 +238,7 @@ Public Class Users
     ''' </summary>
     Public Function Create(Path As String, User As UserProperties, UserPassword As String) As CreateUserErrors
         Try
-            If Not AD.IsExists(User.Name, "user", "samAccountName") Then
+            If Not AD.IsExists(User.AccountName, "user", "samAccountName") Then
                 Dim Guid As String = AD.CreateObject(Path, User.Name, "user")
                 'User Login
                 AD.InvokeSet(Guid, "samAccountName", User.AccountName)

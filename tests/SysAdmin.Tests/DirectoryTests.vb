@@ -43,8 +43,11 @@ Public Class DirectoryTests
     Public Sub CreateGivesEachOutcome()
         Dim users As New Users
         users.Delete(CreateUser("Create Test"))
-        ' The name is looked up as an account name: jdoe is Jane Doe's.
-        Assert.Equal(Users.CreateUserErrors.UserExists, users.Create(Staff, NewUser("jdoe"), "Str0ng!Passw0rd"))
+        ' A new name with a taken login (Jane Doe's) adds nothing.
+        Dim taken As UserProperties = NewUser("Janet Doe")
+        taken.AccountName = "jdoe"
+        Assert.Equal(Users.CreateUserErrors.UserExists, users.Create(Staff, taken, "Str0ng!Passw0rd"))
+        Assert.Equal(String.Empty, AD.FindObject("Janet Doe", "user"))
         ' A refused password removes the new object again.
         Assert.Equal(Users.CreateUserErrors.PasswordBad, users.Create(Staff, NewUser("Short Password"), "abc"))
         Assert.Equal(String.Empty, AD.FindObject("Short Password", "user"))

@@ -29,8 +29,8 @@ Public Class WebTests
         Return IO.Path.Combine(IO.Path.GetDirectoryName(GetType(WebTests).Assembly.Location), "../../../../../003_SysAdminWEWeb/src/", Name)
     End Function
 
-    Private Shared Function CreateUser(Name As String, Password As String) As String
-        Dim user As String = "<User><Name>" & Name & "</Name><AccountName>" & Name.Replace(" ", "").ToLower & "</AccountName>" &
+    Private Shared Function CreateUser(Name As String, Password As String, Optional AccountName As String = Nothing) As String
+        Dim user As String = "<User><Name>" & Name & "</Name><AccountName>" & If(AccountName, Name.Replace(" ", "").ToLower) & "</AccountName>" &
             "<DisplayName>" & Name & "</DisplayName><UserAccount><NormalAccount>true</NormalAccount></UserAccount></User>"
         Return Value(Soap(Admin, "Users", "CreateUser", "<Path>" & Staff & "</Path>" & user & "<UserPassword>" & Password & "</UserPassword>"), "CreateUserResult")
     End Function
@@ -102,7 +102,9 @@ Public Class WebTests
     <Fact>
     Public Sub UserCreate()
         Assert.Equal("None", CreateUser("webcreate", "Str0ng!Passw0rd"))
-        Assert.Equal("UserExists", CreateUser("webcreate", "Str0ng!Passw0rd"))
+        ' A new name with a taken login adds nothing.
+        Assert.Equal("UserExists", CreateUser("Web Create Again", "Str0ng!Passw0rd", "webcreate"))
+        Assert.Equal("", Directory("FindObject", "Name", "Web Create Again", "objectCategory", "user"))
         Post(Admin, "Users", "DeleteUser", "GuidId", Directory("ConvertPathToGuid", "Path", Directory("FindObject", "Name", "webcreate", "objectCategory", "user")))
         Assert.Equal("PasswordBad", CreateUser("Web Short", "abc"))
         Assert.Equal("", Directory("FindObject", "Name", "Web Short", "objectCategory", "user"))
