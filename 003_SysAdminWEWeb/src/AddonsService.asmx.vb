@@ -108,11 +108,11 @@ Public Class AddonsService
             Dim pXDocumentMenu As New XDocument
             pXDocumentMenu = XDocument.Parse(ConfigFileContent)
             'Select all addons within section
-            For Each EachSection In (From AddonSection In pXDocumentMenu.Descendants(Section) Select AddonSection)
+            For Each EachAddon In (From AddonSection In pXDocumentMenu.Descendants(Section) From AddonItem In AddonSection.Elements("AddOn") Select AddonItem)
                 Try
-                    If EachSection.Element("AddOn").Attribute("Name").Value = Name Then
+                    If EachAddon.Attribute("Name").Value = Name Then
                         'Disable setting
-                        EachSection.Element("AddOn").Attribute("Disabled").Value = Action.ToString
+                        EachAddon.Attribute("Disabled").Value = Action.ToString
                     End If
                 Catch
                 End Try
@@ -146,16 +146,17 @@ Public Class AddonsService
             Dim pXDocumentMenu As New XDocument
             pXDocumentMenu = XDocument.Parse(ConfigFileContent)
             'Select all addons within section
-            Dim Addons = From AddonSection In pXDocumentMenu.Descendants(Section) Select AddonSection
+            Dim Addons = From AddonSection In pXDocumentMenu.Descendants(Section) From AddonItem In AddonSection.Elements("AddOn") Select AddonItem
 
             Dim DirectoryToERemove As String = String.Empty
-            For Each EachSection As XElement In Addons
+            'Walk a copy: removing an addon ends a walk over the menu itself
+            For Each EachAddon As XElement In Addons.ToList
                 Try
-                    If EachSection.Element("AddOn").Attribute("Name").Value = Name Then
+                    If EachAddon.Attribute("Name").Value = Name Then
                         'Get assembly to remove from file system
-                        DirectoryToERemove = EachSection.Element("AddOn").Attribute("Assembly").Value
+                        DirectoryToERemove = EachAddon.Attribute("Assembly").Value
                         'Remove addon from menu 
-                        EachSection.Element("AddOn").Remove()
+                        EachAddon.Remove()
                     End If
                 Catch
                 End Try

@@ -213,22 +213,32 @@ Public Class WebTests
     Public Sub AddonGalleryInstallAndSettings()
         Assert.Equal("Management", XElement.Parse(Post(Admin, "AddonsService", "GetMenu", "type", "Management").Value).Name.LocalName)
         Dim offered = XElement.Parse(Post(Admin, "AddonsService", "GetGallery", "Type", "Management").Value).Elements("AddOn").Single
-        Dim addon As String = String.Concat(From field In New String() {"Name", "Description", "Assembly", "Type", "Section", "Version", "Author"}
-                                            Select "<" & field & ">" & CStr(offered.Attribute(field)) & "</" & field & ">")
-        Assert.Equal("true", Value(Soap(Admin, "AddonsService", "Install", "<Addon>" & addon & "</Addon>"), "InstallResult"))
+        ' Installs the offered add-on under Name.
+        Dim install = Function(Name As String) Value(Soap(Admin, "AddonsService", "Install", "<Addon>" & String.Concat(
+                From field In New String() {"Name", "Description", "Assembly", "Type", "Section", "Version", "Author"}
+                Select "<" & field & ">" & If(field = "Name", Name, CStr(offered.Attribute(field))) & "</" & field & ">") & "</Addon>"), "InstallResult")
+        Dim installed = Function() XElement.Parse(Post(Admin, "AddonsService", "GetInstalled", "Type", "Management").Value).Element("General").Elements("AddOn").ToList
+        Assert.Equal("true", install("Disk Report"))
 
-        Dim installed = XElement.Parse(Post(Admin, "AddonsService", "GetInstalled", "Type", "Management").Value).Element("General").Element("AddOn")
-        Assert.Equal("DiskReport", CStr(installed.Attribute("Assembly")))
+        Assert.Equal("DiskReport", CStr(installed().Single.Attribute("Assembly")))
         Assert.Contains("<ComputerName>localhost</ComputerName>", Post(Admin, "AddonsService", "GetConfig", "Addon", "DiskReport").Value)
         Soap(Admin, "AddonsService", "SetConfig", "<Addon>DiskReport</Addon><cfg>&lt;Config/&gt;</cfg>")
         Assert.Equal("<Config/>", Post(Admin, "AddonsService", "GetConfig", "Addon", "DiskReport").Value)
 
+        ' A second add-on of the section: the same one under another name.
+        Assert.Equal("true", install("Disk Report 2"))
+        Post(Admin, "AddonsService", "Disable", "Type", "Management", "Section", "General", "Name", "Disk Report 2", "Action", "true")
+        Assert.Equal(New Boolean() {False, True}, installed().Select(Function(a) CBool(a.Attribute("Disabled"))).ToArray)
         Post(Admin, "AddonsService", "Disable", "Type", "Management", "Section", "General", "Name", "Disk Report", "Action", "true")
-        installed = XElement.Parse(Post(Admin, "AddonsService", "GetInstalled", "Type", "Management").Value).Element("General").Element("AddOn")
-        Assert.Equal("True", CStr(installed.Attribute("Disabled")))
+        Assert.Equal(New Boolean() {True, True}, installed().Select(Function(a) CBool(a.Attribute("Disabled"))).ToArray)
 
+        Post(Admin, "AddonsService", "Uninstall", "Type", "Management", "Section", "General", "Name", "Disk Report 2")
+        Assert.Equal("Disk Report", CStr(installed().Single.Attribute("Name")))
+        Assert.False(IO.Directory.Exists(SiteFile("ClientBin/DiskReport")))
+        ' Installing the first again brings back the folder the two share; Uninstall removes both entries of that name.
+        Assert.Equal("true", install("Disk Report"))
         Post(Admin, "AddonsService", "Uninstall", "Type", "Management", "Section", "General", "Name", "Disk Report")
-        Assert.Null(XElement.Parse(Post(Admin, "AddonsService", "GetInstalled", "Type", "Management").Value).Element("General").Element("AddOn"))
+        Assert.Empty(installed())
         Assert.False(IO.Directory.Exists(SiteFile("ClientBin/DiskReport")))
     End Sub
 
