@@ -304,7 +304,8 @@ Public Class AddonsService
             Dim pXDocumentAdministrators As New XDocument
             pXDocumentAdministrators = XDocument.Parse(ConfigFileContent)
 
-            For Each pXElement In pXDocumentAdministrators.Root.Elements
+            'Walk a copy: removing an administrator ends a walk over the file itself
+            For Each pXElement In pXDocumentAdministrators.Root.Elements.ToList
                 Try
                     If pXElement.Attribute("Name").Value.ToLower = Username.ToLower Then
                         pXElement.Remove()

@@ -47,7 +47,8 @@ Public Class WebTests
     <Fact>
     Public Sub Administrators()
         Post(Admin, "AddonsService", "AdministratorAdd", "Username", "Helper")
-        Assert.Equal(New String() {"example\admin", "example\helper"}, Post(Admin, "AddonsService", "AdministratorsList").Elements.Select(Function(e) e.Value).ToArray)
+        Post(Admin, "AddonsService", "AdministratorAdd", "Username", "helper")
+        Assert.Equal(New String() {"example\admin", "example\helper", "example\helper"}, Post(Admin, "AddonsService", "AdministratorsList").Elements.Select(Function(e) e.Value).ToArray)
         Post(Admin, "AddonsService", "AdministratorDelete", "Username", "EXAMPLE\Helper")
         Assert.Equal(New String() {"example\admin"}, Post(Admin, "AddonsService", "AdministratorsList").Elements.Select(Function(e) e.Value).ToArray)
     End Sub
