@@ -15,6 +15,7 @@ Public Class ActiveDirectoryService
     Public Sub Invoke(Guid As String, MethodName As String, Value As Object)
         If Authentication.IsValid(HttpContext.Current.User) Then
             AD.Invoke(Guid, MethodName, Value)
+            DirectoryCache.Clear()
         End If
     End Sub
 
@@ -22,6 +23,7 @@ Public Class ActiveDirectoryService
     Public Sub InvokeSet(ByRef Guid As String, propertyName As String, obj As Object)
         If Authentication.IsValid(HttpContext.Current.User) Then
             AD.InvokeSet(Guid, propertyName, obj)
+            DirectoryCache.Clear()
         End If
     End Sub
 
@@ -29,6 +31,7 @@ Public Class ActiveDirectoryService
     Public Sub InvokeSetListString(ByRef Guid As String, propertyName As String, lst As List(Of String))
         If Authentication.IsValid(HttpContext.Current.User) Then
             AD.InvokeSetListString(Guid, propertyName, lst)
+            DirectoryCache.Clear()
         End If
     End Sub
 
@@ -36,6 +39,7 @@ Public Class ActiveDirectoryService
     Public Sub InvokeSetBytes(ByRef Guid As String, propertyName As String, lst As Byte())
         If Authentication.IsValid(HttpContext.Current.User) Then
             AD.InvokeSetBytes(Guid, propertyName, lst)
+            DirectoryCache.Clear()
         End If
     End Sub
 
@@ -71,6 +75,7 @@ Public Class ActiveDirectoryService
         Dim result As String = String.Empty
         If Authentication.IsValid(HttpContext.Current.User) Then
             result = AD.CreateObject(Path, Name, objectCategory)
+            DirectoryCache.Clear()
         End If
         Return result
     End Function
@@ -79,6 +84,7 @@ Public Class ActiveDirectoryService
     Public Sub Delete(Guid As String)
         If Authentication.IsValid(HttpContext.Current.User) Then
             AD.Delete(Guid)
+            DirectoryCache.Clear()
         End If
     End Sub
 
@@ -113,6 +119,7 @@ Public Class ActiveDirectoryService
     Public Sub Move(MoveFrom As String, MoveTo As String)
         If Authentication.IsValid(HttpContext.Current.User) Then
             AD.Move(MoveFrom, MoveTo)
+            DirectoryCache.Clear()
         End If
     End Sub
 
@@ -120,6 +127,7 @@ Public Class ActiveDirectoryService
     Public Sub MemberOfAdd(ObjectName As String, MemberOf As String)
         If Authentication.IsValid(HttpContext.Current.User) Then
             AD.MemberOfAdd(ObjectName, MemberOf)
+            DirectoryCache.Clear()
         End If
     End Sub
 
@@ -127,6 +135,7 @@ Public Class ActiveDirectoryService
     Public Sub MemberOfDelete(ObjectName As String, MemberOf As String)
         If Authentication.IsValid(HttpContext.Current.User) Then
             AD.MemberOfDelete(ObjectName, MemberOf)
+            DirectoryCache.Clear()
         End If
     End Sub
 

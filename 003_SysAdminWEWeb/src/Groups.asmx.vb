@@ -39,6 +39,7 @@ Public Class GroupsService
         If Authentication.IsValid(Context.User) Then
             Dim Groups As New Groups
             Groups.Edit(GuidId, group)
+            DirectoryCache.Clear()
          End If
     End Sub
 
@@ -46,6 +47,7 @@ Public Class GroupsService
         If Authentication.IsValid(Context.User) Then
             Dim Groups As New Groups
             Groups.Delete(GuidId)
+            DirectoryCache.Clear()
          End If
     End Sub
 

@@ -40,6 +40,7 @@ Public Class ComputersService
         If Authentication.IsValid(Context.User) Then
             Dim Computers As New Computers
             Computers.Edit(GuidId, computer)
+            DirectoryCache.Clear()
          End If
     End Sub
 
@@ -47,6 +48,7 @@ Public Class ComputersService
         If Authentication.IsValid(Context.User) Then
              Dim Computers As New Computers
             Computers.Delete(GuidId)
+            DirectoryCache.Clear()
         End If
     End Sub
 

@@ -42,13 +42,15 @@ Public Class UsersService
         If Authentication.IsValid(Context.User) Then
             Dim Users As New Users
             Users.Edit(GuidId, user)
+            DirectoryCache.Clear()
         End If
     End Sub
 
     <WebMethod()> Public Function CreateUser(ByVal Path As String, ByVal User As UserProperties, ByVal UserPassword As String) As Users.CreateUserErrors
         If Authentication.IsValid(Context.User) Then
             Dim Users As New Users
-            Return Users.Create(Path, User, UserPassword)
+            CreateUser = Users.Create(Path, User, UserPassword)
+            DirectoryCache.Clear()
         End If
     End Function
 
@@ -56,6 +58,7 @@ Public Class UsersService
         If Authentication.IsValid(Context.User) Then
             Dim Users As New Users
             Users.Delete(GuidId)
+            DirectoryCache.Clear()
         End If
     End Sub
     <WebMethod()> Public Function GetUsersCount(ByVal Value As String) As Integer

@@ -14,6 +14,13 @@ Public Class WebTests
     End Function
 
     ''' <summary>
+    ''' What a list method of Service (GetUsers, GetComputers, GetGroups) gives for Filter.
+    ''' </summary>
+    Private Shared Function Listed(Service As String, Method As String, Filter As String) As XElement
+        Return Post(Admin, Service, Method, "Value", Filter, "Sort", "CN")
+    End Function
+
+    ''' <summary>
     ''' Calls ActiveDirectoryService over SOAP: paths such as "LDAP://&lt;GUID=...&gt;" don't pass
     ''' the request validation of HTTP POST.
     ''' </summary>
@@ -88,7 +95,9 @@ Public Class WebTests
             user.Element(Tempuri + "UserMustChangePasswordAtNextLogon").Value = "true"
             user.Element(Tempuri + "MemberOf").Add(New XElement(Tempuri + "string", "CN=Managers,OU=Staff,DC=example,DC=local"))
             user.Add(New XElement(Tempuri + "Title", "Clerk"))
+            Assert.Null(Value(Listed("Users", "GetUsers", "(cn=Web Edit)").Elements.Single, "Title"))
             Soap(Admin, "Users", "SetUserProperties", "<GuidId>" & guid & "</GuidId>" & user.ToString)
+            Assert.Equal("Clerk", Value(Listed("Users", "GetUsers", "(cn=Web Edit)").Elements.Single, "Title"))
 
             user = Post(Admin, "Users", "GetUserProperties", "GuidId", guid)
             Assert.Equal("Clerk", Value(user, "Title"))
@@ -102,7 +111,9 @@ Public Class WebTests
 
     <Fact>
     Public Sub UserCreate()
+        Assert.Empty(Listed("Users", "GetUsers", "(cn=webcreate)").Elements)
         Assert.Equal("None", CreateUser("webcreate", "Str0ng!Passw0rd"))
+        Assert.Equal(New String() {"webcreate"}, Names(Listed("Users", "GetUsers", "(cn=webcreate)")))
         ' A new name with a taken login adds nothing.
         Assert.Equal("UserExists", CreateUser("Web Create Again", "Str0ng!Passw0rd", "webcreate"))
         Assert.Equal("", Directory("FindObject", "Name", "Web Create Again", "objectCategory", "user"))
@@ -115,8 +126,10 @@ Public Class WebTests
     Public Sub UserDelete()
         Dim guid As String = Directory("CreateObject", "Path", Staff, "Name", "Web Delete", "objectCategory", "user")
         Assert.True(CBool(Directory("IsExists", "Name", "Web Delete", "ObjectCategory", "user", "PropertyName", "cn")))
+        Assert.Equal("1", Post(Admin, "Users", "GetUsersCount", "Value", "(cn=Web Delete)").Value)
         Post(Admin, "Users", "DeleteUser", "GuidId", guid)
         Assert.False(CBool(Directory("IsExists", "Name", "Web Delete", "ObjectCategory", "user", "PropertyName", "cn")))
+        Assert.Equal("0", Post(Admin, "Users", "GetUsersCount", "Value", "(cn=Web Delete)").Value)
     End Sub
 
     <Fact>
@@ -133,11 +146,15 @@ Public Class WebTests
         Assert.Equal("example.local/Workstations/WS02", Value(computer, "CanonicalName"))
         computer.Name = Tempuri + "computer"
         computer.Add(New XElement(Tempuri + "Location", "Lab"))
+        computer.Add(New XElement(Tempuri + "Description", "Lab PC"))
         Soap(Admin, "Others", "SetComputerProperties", "<GuidId>" & guid & "</GuidId>" & computer.ToString)
         Assert.Equal("Lab", Value(Post(Admin, "Others", "GetComputerProperties", "GuidId", guid), "Location"))
+        Assert.Equal("Lab PC", Value(Listed("Others", "GetComputers", "(&(objectCategory=computer)(cn=WS*))").Elements.Last, "Description"))
 
         Dim spare As String = Directory("CreateObject", "Path", "LDAP://OU=Workstations,DC=example,DC=local", "Name", "WS99", "objectCategory", "computer")
+        Assert.Equal(New String() {"WS99"}, Names(Listed("Others", "GetComputers", "(cn=WS99)")))
         Post(Admin, "Others", "DeleteComputer", "GuidId", spare)
+        Assert.Empty(Listed("Others", "GetComputers", "(cn=WS99)").Elements)
         Assert.Equal("", Directory("FindObject", "Name", "WS99", "objectCategory", "computer"))
     End Sub
 
@@ -151,9 +168,12 @@ Public Class WebTests
         Assert.Equal("-2147483646", Value(group, "GroupType"))
         group.Name = Tempuri + "group"
         group.Add(New XElement(Tempuri + "Description", "Web team"))
+        Assert.Null(Value(Listed("Groups", "GetGroups", "(cn=Web Group)").Elements.Single, "Description"))
         Soap(Admin, "Groups", "SetGroupProperties", "<GuidId>" & guid & "</GuidId>" & group.ToString)
         Assert.Equal("Web team", Value(Post(Admin, "Groups", "GetGroupProperties", "GuidId", guid), "Description"))
+        Assert.Equal("Web team", Value(Listed("Groups", "GetGroups", "(cn=Web Group)").Elements.Single, "Description"))
         Post(Admin, "Groups", "DeleteGroup", "GuidId", guid)
+        Assert.Empty(Listed("Groups", "GetGroups", "(cn=Web Group)").Elements)
         Assert.Equal("", Directory("FindObject", "Name", "Web Group", "objectCategory", "group"))
     End Sub
 
@@ -190,7 +210,9 @@ Public Class WebTests
             Assert.Equal("John Smith", Directory("GetManageName", "Path", JohnSmith))
             Assert.Equal("LDAP://CN=Domain Users,CN=Users,DC=example,DC=local", Directory("GetGroupPathByPrimaryGroupToken", "Id", "513"))
 
+            Assert.Null(Value(Listed("Users", "GetUsers", "(cn=Web Ops)").Elements.Single, "Description"))
             Soap(Admin, "ActiveDirectoryService", "InvokeSet", "<Guid>" & guid & "</Guid><propertyName>description</propertyName><obj xsi:type=""xsd:string"">Ops</obj>")
+            Assert.Equal("Ops", Value(Listed("Users", "GetUsers", "(cn=Web Ops)").Elements.Single, "Description"))
             Soap(Admin, "ActiveDirectoryService", "InvokeSetListString", "<Guid>" & guid & "</Guid><propertyName>url</propertyName><lst><string>http://a.example</string><string>http://b.example</string></lst>")
             Soap(Admin, "ActiveDirectoryService", "Invoke", "<Guid>" & guid & "</Guid><MethodName>SetPassword</MethodName><Value xsi:type=""xsd:string"">Str0ng!Passw0rd</Value>")
             Dim entry = AD.GetDirectoryEntry(path)
