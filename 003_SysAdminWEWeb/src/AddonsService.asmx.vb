@@ -88,11 +88,11 @@ Public Class AddonsService
 
     <WebMethod()> _
     Public Function Disable(Type As AddonTypes, Section As String, Name As String, Action As Boolean) As Boolean
-        Dim result As Boolean = True
+        Dim result As Boolean = Authentication.IsValid(HttpContext.Current.User)
 
         Dim ConfigFileContent As String = String.Empty
         Dim ConfigFileName As String = String.Empty
-        If Authentication.IsValid(HttpContext.Current.User) Then
+        If result Then
             'Load menu according to its type
             Select Case Type
                 Case AddonTypes.Management : ConfigFileName = "Management.config"
@@ -125,11 +125,11 @@ Public Class AddonsService
 
     <WebMethod()> _
     Public Function Uninstall(Type As AddonTypes, Section As String, Name As String) As Boolean
-        Dim result As Boolean = True
+        Dim result As Boolean = Authentication.IsValid(HttpContext.Current.User)
 
         Dim ConfigFileContent As String = String.Empty
         Dim ConfigFileName As String = String.Empty
-        If Authentication.IsValid(HttpContext.Current.User) Then
+        If result Then
             'Load menu according to its type
             Select Case Type
                 Case AddonTypes.Management : ConfigFileName = "Management.config"
@@ -186,8 +186,8 @@ Public Class AddonsService
 
     <WebMethod()> _
     Public Function Install(Addon As Addons.AddonStructure) As Boolean
-        Dim result As Boolean = True
-        If Authentication.IsValid(HttpContext.Current.User) Then
+        Dim result As Boolean = Authentication.IsValid(HttpContext.Current.User)
+        If result Then
             'Create directory for addon file system
             Dim pDirectoryInfo As New DirectoryInfo(ClientBinPath(Addon.Assembly))
             'If directory exists then remove files from it
@@ -256,8 +256,8 @@ Public Class AddonsService
 
     <WebMethod()> _
     Public Function AdministratorAdd(Username As String) As Boolean
-        Dim result As Boolean = True
-        If Authentication.IsValid(HttpContext.Current.User) Then
+        Dim result As Boolean = Authentication.IsValid(HttpContext.Current.User)
+        If result Then
             Dim ConfigFileContent As String = String.Empty
             Const ConfigFileName As String = "Administrators.config"
             'Create object to read file
@@ -290,8 +290,8 @@ Public Class AddonsService
 
     <WebMethod()> _
     Public Function AdministratorDelete(Username As String) As Boolean
-        Dim result As Boolean = True
-        If Authentication.IsValid(HttpContext.Current.User) Then
+        Dim result As Boolean = Authentication.IsValid(HttpContext.Current.User)
+        If result Then
             Dim ConfigFileContent As String = String.Empty
             Const ConfigFileName As String = "Administrators.config"
             'Create object to read file
