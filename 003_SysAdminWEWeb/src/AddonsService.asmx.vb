@@ -29,7 +29,7 @@ Public Class AddonsService
             Case AddonTypes.Reports : FileName = "Reports.config"
         End Select
 
-        Using pFileStream As New FileStream(Server.MapPath("Config/Menu/" & FileName), FileMode.Open)
+        Using pFileStream As New FileStream(Server.MapPath("Config/Menu/" & FileName), FileMode.Open, FileAccess.Read)
             Using pStreamReader As New StreamReader(pFileStream)
                 result = pStreamReader.ReadToEnd
             End Using
@@ -78,7 +78,7 @@ Public Class AddonsService
             Case AddonTypes.Reports : FileName = "Reports.config"
         End Select
 
-        Using pFileStream As New FileStream(Server.MapPath("Config/Menu/" & FileName), FileMode.Open)
+        Using pFileStream As New FileStream(Server.MapPath("Config/Menu/" & FileName), FileMode.Open, FileAccess.Read)
             Using pStreamReader As New StreamReader(pFileStream)
                 result = pStreamReader.ReadToEnd
             End Using
