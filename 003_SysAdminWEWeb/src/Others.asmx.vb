@@ -59,8 +59,10 @@ Public Class ComputersService
         
         If Authentication.IsValid(Context.User) Then
             Try
-                Dim Ping As New System.Net.NetworkInformation.Ping
-                Dim PingInfo As PingReply = Ping.Send(ComputerName)
+                Dim PingInfo As PingReply
+                Using Ping As New System.Net.NetworkInformation.Ping
+                    PingInfo = Ping.Send(ComputerName)
+                End Using
                 If PingInfo.Status = System.Net.NetworkInformation.IPStatus.Success Then
                     Property_Object.Value = True
                 Else
