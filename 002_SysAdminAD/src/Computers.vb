@@ -219,7 +219,7 @@ Public Class Computers
         ' goes on with the next one, so a partial or empty list can come back with no sign of
         ' failure.
         On Error Resume Next
-        registry = Microsoft.Win32.RegistryKey.OpenRemoteBaseKey(Microsoft.Win32.RegistryHive.LocalMachine, ComputerName).OpenSubKey("Software", True).OpenSubKey("Microsoft").OpenSubKey("Windows").OpenSubKey("CurrentVersion").OpenSubKey("Uninstall")
+        registry = Microsoft.Win32.RegistryKey.OpenRemoteBaseKey(Microsoft.Win32.RegistryHive.LocalMachine, ComputerName).OpenSubKey("Software").OpenSubKey("Microsoft").OpenSubKey("Windows").OpenSubKey("CurrentVersion").OpenSubKey("Uninstall")
         For i As Integer = 0 To registry.GetSubKeyNames.Length() - 1
             Dim reg As Microsoft.Win32.RegistryKey
             reg = registry.OpenSubKey(registry.GetSubKeyNames.GetValue(i))
