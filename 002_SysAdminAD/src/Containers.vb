@@ -14,22 +14,22 @@ Public Class Containers
     ''' </summary>
     Public Function List(ByVal Path As String) As List(Of ContainersListItem)
         Dim result As New List(Of ContainersListItem)
-        result = List2(Path, "container")
-        result.AddRange(List2(Path, "builtinDomain"))
-        result.AddRange(List2(Path, "organizationalUnit"))
+        result = ListByCategory(Path, "container")
+        result.AddRange(ListByCategory(Path, "builtinDomain"))
+        result.AddRange(ListByCategory(Path, "organizationalUnit"))
         result.Sort(Function(n1 As ContainersListItem, n2 As ContainersListItem) n1.Name.CompareTo(n2.Name))
         Return result
     End Function
 
-    Private Function List2(ByVal objectCategory As String) As List(Of ContainersListItem)
-        Return List2(Nothing, objectCategory)
+    Private Function ListByCategory(ByVal objectCategory As String) As List(Of ContainersListItem)
+        Return ListByCategory(Nothing, objectCategory)
     End Function
 
     ''' <summary>
     ''' Any failure, such as a bad path or a failed search, is swallowed. The items gathered up
     ''' to that point are returned, possibly none.
     ''' </summary>
-    Private Function List2(ByVal Path As String, ByVal objectCategory As String) As List(Of ContainersListItem)
+    Private Function ListByCategory(ByVal Path As String, ByVal objectCategory As String) As List(Of ContainersListItem)
         Dim result As New List(Of ContainersListItem)
         Try
             Dim directoryObject As DirectoryEntry
