@@ -148,13 +148,13 @@ Public Class AddonsService
             'Select all addons within section
             Dim Addons = From AddonSection In pXDocumentMenu.Descendants(Section) From AddonItem In AddonSection.Elements("AddOn") Select AddonItem
 
-            Dim DirectoryToERemove As String = String.Empty
+            Dim DirectoryToRemove As String = String.Empty
             'Walk a copy: removing an addon ends a walk over the menu itself
             For Each EachAddon As XElement In Addons.ToList
                 Try
                     If EachAddon.Attribute("Name").Value = Name Then
                         'Get assembly to remove from file system
-                        DirectoryToERemove = EachAddon.Attribute("Assembly").Value
+                        DirectoryToRemove = EachAddon.Attribute("Assembly").Value
                         'Remove addon from menu 
                         EachAddon.Remove()
                     End If
@@ -162,8 +162,8 @@ Public Class AddonsService
                 End Try
             Next
             pXDocumentMenu.Save(Server.MapPath("Config/Menu/" & ConfigFileName))
-            If DirectoryToERemove <> String.Empty Then
-                Dim pDirectoryInfo As New DirectoryInfo(Server.MapPath("ClientBin/" & DirectoryToERemove))
+            If DirectoryToRemove <> String.Empty Then
+                Dim pDirectoryInfo As New DirectoryInfo(Server.MapPath("ClientBin/" & DirectoryToRemove))
                 pDirectoryInfo.Delete(True)
             End If
         End If
