@@ -266,36 +266,33 @@ Public Class Computers
         Const ADS_UF_PASSWORD_EXPIRED As Integer = &H800000
         Const ADS_UF_TRUSTED_TO_AUTHENTICATE_FOR_DELEGATION As Integer = &H1000000
 
-        Dim temp As Integer
-        temp = CInt(Value)
-
-        If (temp And ADS_UF_SCRIPT) = ADS_UF_SCRIPT Then uac.Script = True
-        If (temp And ADS_UF_ACCOUNTDISABLE) = ADS_UF_ACCOUNTDISABLE Then uac.AccountDisable = True
-        If (temp And ADS_UF_HOMEDIR_REQUIRED) = ADS_UF_HOMEDIR_REQUIRED Then uac.HomeDirRequired = True
-        If (temp And ADS_UF_LOCKOUT) = ADS_UF_LOCKOUT Then uac.Lockout = True
-        If (temp And ADS_UF_PASSWD_NOTREQD) = ADS_UF_PASSWD_NOTREQD Then uac.PasswordNotRequired = True
-        If (temp And ADS_UF_ENCRYPTED_TEXT_PASSWORD_ALLOWED) = ADS_UF_ENCRYPTED_TEXT_PASSWORD_ALLOWED Then uac.EncryptedTextPwdAllOwed = True
-        If (temp And ADS_UF_TEMP_DUPLICATE_ACCOUNT) = ADS_UF_TEMP_DUPLICATE_ACCOUNT Then uac.TempDuplicateAccount = True
-        If (temp And ADS_UF_NORMAL_ACCOUNT) = ADS_UF_NORMAL_ACCOUNT Then uac.NormalAccount = True
-        If (temp And ADS_UF_INTERDOMAIN_TRUST_ACCOUNT) = ADS_UF_INTERDOMAIN_TRUST_ACCOUNT Then uac.InterDomainTrustAccount = True
-        If (temp And ADS_UF_WORKSTATION_TRUST_ACCOUNT) = ADS_UF_WORKSTATION_TRUST_ACCOUNT Then uac.WorkstationTrustAccount = True
-        If (temp And ADS_UF_SERVER_TRUST_ACCOUNT) = ADS_UF_SERVER_TRUST_ACCOUNT Then uac.ServerTrustAccount = True
-        If (temp And ADS_UF_DONT_EXPIRE_PASSWD) = ADS_UF_DONT_EXPIRE_PASSWD Then uac.DontExpirePassword = True
-        If (temp And ADS_UF_MNS_LOGON_ACCOUNT) = ADS_UF_MNS_LOGON_ACCOUNT Then uac.MnsLogonAccount = True
-        If (temp And ADS_UF_SMARTCARD_REQUIRED) = ADS_UF_SMARTCARD_REQUIRED Then uac.SmartCardRequired = True
-        If (temp And ADS_UF_TRUSTED_FOR_DELEGATION) = ADS_UF_TRUSTED_FOR_DELEGATION Then uac.TrustedForDelegation = True
-        If (temp And ADS_UF_NOT_DELEGATED) = ADS_UF_NOT_DELEGATED Then uac.NotDelegated = True
-        If (temp And ADS_UF_USE_DES_KEY_ONLY) = ADS_UF_USE_DES_KEY_ONLY Then uac.UseDesKeyOnly = True
-        If (temp And ADS_UF_DONT_REQUIRE_PREAUTH) = ADS_UF_DONT_REQUIRE_PREAUTH Then uac.DontReqPreAuth = True
-        If (temp And ADS_UF_PASSWORD_EXPIRED) = ADS_UF_PASSWORD_EXPIRED Then uac.PasswordExpired = True
-        If (temp And ADS_UF_TRUSTED_TO_AUTHENTICATE_FOR_DELEGATION) = ADS_UF_TRUSTED_TO_AUTHENTICATE_FOR_DELEGATION Then uac.TrustedToAuthForDelegation = True
+        If (Value And ADS_UF_SCRIPT) = ADS_UF_SCRIPT Then uac.Script = True
+        If (Value And ADS_UF_ACCOUNTDISABLE) = ADS_UF_ACCOUNTDISABLE Then uac.AccountDisable = True
+        If (Value And ADS_UF_HOMEDIR_REQUIRED) = ADS_UF_HOMEDIR_REQUIRED Then uac.HomeDirRequired = True
+        If (Value And ADS_UF_LOCKOUT) = ADS_UF_LOCKOUT Then uac.Lockout = True
+        If (Value And ADS_UF_PASSWD_NOTREQD) = ADS_UF_PASSWD_NOTREQD Then uac.PasswordNotRequired = True
+        If (Value And ADS_UF_ENCRYPTED_TEXT_PASSWORD_ALLOWED) = ADS_UF_ENCRYPTED_TEXT_PASSWORD_ALLOWED Then uac.EncryptedTextPwdAllOwed = True
+        If (Value And ADS_UF_TEMP_DUPLICATE_ACCOUNT) = ADS_UF_TEMP_DUPLICATE_ACCOUNT Then uac.TempDuplicateAccount = True
+        If (Value And ADS_UF_NORMAL_ACCOUNT) = ADS_UF_NORMAL_ACCOUNT Then uac.NormalAccount = True
+        If (Value And ADS_UF_INTERDOMAIN_TRUST_ACCOUNT) = ADS_UF_INTERDOMAIN_TRUST_ACCOUNT Then uac.InterDomainTrustAccount = True
+        If (Value And ADS_UF_WORKSTATION_TRUST_ACCOUNT) = ADS_UF_WORKSTATION_TRUST_ACCOUNT Then uac.WorkstationTrustAccount = True
+        If (Value And ADS_UF_SERVER_TRUST_ACCOUNT) = ADS_UF_SERVER_TRUST_ACCOUNT Then uac.ServerTrustAccount = True
+        If (Value And ADS_UF_DONT_EXPIRE_PASSWD) = ADS_UF_DONT_EXPIRE_PASSWD Then uac.DontExpirePassword = True
+        If (Value And ADS_UF_MNS_LOGON_ACCOUNT) = ADS_UF_MNS_LOGON_ACCOUNT Then uac.MnsLogonAccount = True
+        If (Value And ADS_UF_SMARTCARD_REQUIRED) = ADS_UF_SMARTCARD_REQUIRED Then uac.SmartCardRequired = True
+        If (Value And ADS_UF_TRUSTED_FOR_DELEGATION) = ADS_UF_TRUSTED_FOR_DELEGATION Then uac.TrustedForDelegation = True
+        If (Value And ADS_UF_NOT_DELEGATED) = ADS_UF_NOT_DELEGATED Then uac.NotDelegated = True
+        If (Value And ADS_UF_USE_DES_KEY_ONLY) = ADS_UF_USE_DES_KEY_ONLY Then uac.UseDesKeyOnly = True
+        If (Value And ADS_UF_DONT_REQUIRE_PREAUTH) = ADS_UF_DONT_REQUIRE_PREAUTH Then uac.DontReqPreAuth = True
+        If (Value And ADS_UF_PASSWORD_EXPIRED) = ADS_UF_PASSWORD_EXPIRED Then uac.PasswordExpired = True
+        If (Value And ADS_UF_TRUSTED_TO_AUTHENTICATE_FOR_DELEGATION) = ADS_UF_TRUSTED_TO_AUTHENTICATE_FOR_DELEGATION Then uac.TrustedToAuthForDelegation = True
         ' These four bits have no named constant. They are kept in the Reserved flags so that
         ' SetUserAccountControl can put them back. Bit &H40 and bits above &H1000000 have no
         ' flag and are not carried over.
-        If (temp And &H4) = &H4 Then uac.Reserved4 = True
-        If (temp And &H400) = &H400 Then uac.Reserved1024 = True
-        If (temp And &H4000) = &H4000 Then uac.Reserved16384 = True
-        If (temp And &H8000) = &H8000 Then uac.Reserved32768 = True
+        If (Value And &H4) = &H4 Then uac.Reserved4 = True
+        If (Value And &H400) = &H400 Then uac.Reserved1024 = True
+        If (Value And &H4000) = &H4000 Then uac.Reserved16384 = True
+        If (Value And &H8000) = &H8000 Then uac.Reserved32768 = True
         Return uac
     End Function
 
