@@ -56,7 +56,7 @@ Public Class ADT(Of T As {New})
 
 
                 Dim MyObject As T = Activator.CreateInstance(Of T)()
-                Dim objectType As Type = MyObject.[GetType]()
+                Dim objectType As Type = MyObject.GetType()
                 Dim propertyName As String
                 Dim attrs As Object()
                 For Each prop As PropertyInfo In objectType.GetProperties()
@@ -68,7 +68,7 @@ Public Class ADT(Of T As {New})
                     ' attribute, propertyName stays empty.
                     attrs = Attribute.GetCustomAttributes(prop)
                     For i As Integer = 0 To attrs.Length - 1
-                        If attrs(i).[GetType]().ToString() = "SysAdmin.Types.ADAttribute" Then
+                        If attrs(i).GetType().ToString() = "SysAdmin.Types.ADAttribute" Then
                             propertyName = attrs(i).Name
                             Exit For
                         End If
@@ -84,7 +84,7 @@ Public Class ADT(Of T As {New})
                         Case "guid"
                             prop.SetValue(MyObject, resultItem.GetDirectoryEntry.Guid.ToString, Nothing)
                         Case "path"
-                            prop.SetValue(MyObject, resultItem.GetDirectoryEntry.Path.ToString, Nothing)
+                            prop.SetValue(MyObject, resultItem.GetDirectoryEntry.Path, Nothing)
                         Case Else
                             prop.SetValue(MyObject, AD.GetProperty(resultItem, propertyName), Nothing)
                     End Select
@@ -120,7 +120,7 @@ Public Class ADT(Of T As {New})
             For Each resultItem As SearchResult In _directorySearcher.FindAll()
 
                 Dim MyObject As T = Activator.CreateInstance(Of T)()
-                Dim objectType As Type = MyObject.[GetType]()
+                Dim objectType As Type = MyObject.GetType()
                 Dim propertyName As String
                 Dim attrs As Object()
                 For Each prop As PropertyInfo In objectType.GetProperties()
@@ -129,7 +129,7 @@ Public Class ADT(Of T As {New})
 
                     attrs = Attribute.GetCustomAttributes(prop)
                     For i As Integer = 0 To attrs.Length - 1
-                        If attrs(i).[GetType]().ToString() = "SysAdmin.Types.ADAttribute" Then
+                        If attrs(i).GetType().ToString() = "SysAdmin.Types.ADAttribute" Then
                             propertyName = attrs(i).Name
                             Exit For
                         End If
@@ -142,7 +142,7 @@ Public Class ADT(Of T As {New})
                         Case "guid"
                             prop.SetValue(MyObject, resultItem.GetDirectoryEntry.Guid.ToString, Nothing)
                         Case "path"
-                            prop.SetValue(MyObject, resultItem.GetDirectoryEntry.Path.ToString, Nothing)
+                            prop.SetValue(MyObject, resultItem.GetDirectoryEntry.Path, Nothing)
                         Case Else
                             prop.SetValue(MyObject, AD.GetProperty(resultItem, propertyName), Nothing)
                     End Select
@@ -164,7 +164,7 @@ Public Class ADT(Of T As {New})
         Dim Path As String = AD.ConvertGuidToPath(Guid)
 
         Dim MyObject As T = Activator.CreateInstance(Of T)()
-        Dim objectType As Type = MyObject.[GetType]()
+        Dim objectType As Type = MyObject.GetType()
         Dim propertyName As String
         Dim attrs As Object()
 
@@ -175,7 +175,7 @@ Public Class ADT(Of T As {New})
 
             attrs = Attribute.GetCustomAttributes(prop)
             For i As Integer = 0 To attrs.Length - 1
-                If attrs(i).[GetType]().ToString() = "SysAdmin.Types.ADAttribute" Then
+                If attrs(i).GetType().ToString() = "SysAdmin.Types.ADAttribute" Then
                     propertyName = attrs(i).Name
                     Exit For
                 End If
@@ -189,7 +189,7 @@ Public Class ADT(Of T As {New})
                 Case "guid"
                     prop.SetValue(MyObject, AD.GetDirectoryEntry(Path).Guid.ToString, Nothing)
                 Case "path"
-                    prop.SetValue(MyObject, AD.GetDirectoryEntry(Path).Path.ToString, Nothing)
+                    prop.SetValue(MyObject, AD.GetDirectoryEntry(Path).Path, Nothing)
                 Case Else
                     Dim Value As Object = AD.GetProperty(AD.GetDirectoryEntry(Path), propertyName)
                     ' A List(Of String) property gets a single string value wrapped in a one-item
@@ -262,7 +262,7 @@ Public Class ADT(Of T As {New})
             For Each resultItem As SearchResult In _directorySearcher.FindAll()
 
                 Dim MyObject As T = Activator.CreateInstance(Of T)()
-                Dim objectType As Type = MyObject.[GetType]()
+                Dim objectType As Type = MyObject.GetType()
                 Dim propertyName As String
                 Dim attrs As Object()
                 For Each prop As PropertyInfo In objectType.GetProperties()
@@ -271,7 +271,7 @@ Public Class ADT(Of T As {New})
 
                     attrs = Attribute.GetCustomAttributes(prop)
                     For i As Integer = 0 To attrs.Length - 1
-                        If attrs(i).[GetType]().ToString() = "SysAdmin.Types.ADAttribute" Then
+                        If attrs(i).GetType().ToString() = "SysAdmin.Types.ADAttribute" Then
                             propertyName = attrs(i).Name
                             Exit For
                         End If
@@ -284,7 +284,7 @@ Public Class ADT(Of T As {New})
                         Case "guid"
                             prop.SetValue(MyObject, resultItem.GetDirectoryEntry.Guid.ToString, Nothing)
                         Case "path"
-                            prop.SetValue(MyObject, resultItem.GetDirectoryEntry.Path.ToString, Nothing)
+                            prop.SetValue(MyObject, resultItem.GetDirectoryEntry.Path, Nothing)
                         Case Else
                             prop.SetValue(MyObject, AD.GetProperty(resultItem, propertyName), Nothing)
                     End Select

@@ -48,7 +48,7 @@ Public Class Containers
             For Each found In searcher.FindAll()
                 Dim item As New ContainersListItem
                 item.Guid = found.GetDirectoryEntry.Guid.ToString
-                item.Path = found.GetDirectoryEntry.Path.ToString
+                item.Path = found.GetDirectoryEntry.Path
                 item.Type = objectCategory
                 ' Organizational units are named from their OU attribute; the other categories
                 ' are named from CN.
