@@ -13,8 +13,7 @@ Public Class ADT(Of T As {New})
     ''' SearchSizeLimit.
     ''' </summary>
     Private Shared Function Settings() As SettingItems
-        Dim _configuration As Configuration = New Configuration
-        Return _configuration.Load
+        Return New Configuration().Load
     End Function
 
     Public Shared Function ListAll(Optional objectClass As String = Nothing, Optional objectCategory As String = Nothing, Optional PropertySort As String = Nothing) As List(Of T)

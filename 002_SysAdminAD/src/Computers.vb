@@ -141,17 +141,14 @@ Public Class Computers
     ''' rather than Nothing.
     ''' </summary>
     Public Function ListWithIP() As List(Of ComputersListWithIPItem)
-        Dim result As New List(Of ComputersListWithIPItem)
-        result = ADT(Of ComputersListWithIPItem).ListAll("computer", , "CN")
+        Dim result As List(Of ComputersListWithIPItem) = ADT(Of ComputersListWithIPItem).ListAll("computer", , "CN")
         For i As Integer = 0 To result.Count - 1
-            Dim item As New ComputersListWithIPItem
-            item = result(i)
+            Dim item As ComputersListWithIPItem = result(i)
             Dim IP As String = CheckStatus(item.DNS)
             If IsNothing(IP) Then
                 IP = "N/A"
             End If
             item.IPAddress = IP
-            result(i) = item
         Next
         Return result
     End Function
@@ -161,13 +158,10 @@ Public Class Computers
     ''' item.
     ''' </summary>
     Public Function List(ByVal Value As String, ByVal Sort As String) As List(Of ComputersListItem)
-        Dim result As New List(Of ComputersListItem)
-        result = ADT(Of ComputersListItem).List(Value, Sort)
+        Dim result As List(Of ComputersListItem) = ADT(Of ComputersListItem).List(Value, Sort)
         For i As Integer = 0 To result.Count - 1
-            Dim item As New ComputersListItem
-            item = result(i)
+            Dim item As ComputersListItem = result(i)
             item.UserAccount = GetUserAccountControl(item.UserAccountInt)
-            result(i) = item
         Next
         Return result
     End Function

@@ -13,8 +13,7 @@ Public Class Containers
     ''' has to be sorted again by Name.
     ''' </summary>
     Public Function List(ByVal Path As String) As List(Of ContainersListItem)
-        Dim result As New List(Of ContainersListItem)
-        result = ListByCategory(Path, "container")
+        Dim result As List(Of ContainersListItem) = ListByCategory(Path, "container")
         result.AddRange(ListByCategory(Path, "builtinDomain"))
         result.AddRange(ListByCategory(Path, "organizationalUnit"))
         result.Sort(Function(n1 As ContainersListItem, n2 As ContainersListItem) n1.Name.CompareTo(n2.Name))

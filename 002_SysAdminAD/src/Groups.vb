@@ -107,9 +107,7 @@ Public Class Groups
     End Function
 
     Public Function Detail(ByVal Guid As String) As GroupProperties
-        Dim result As GroupProperties
-        result = ADT(Of GroupProperties).GetProperties(Guid)
-        Return result
+        Return ADT(Of GroupProperties).GetProperties(Guid)
     End Function
 
     ''' <summary>
@@ -117,10 +115,8 @@ Public Class Groups
     ''' GUID.
     ''' </summary>
     Public Function DetailByPath(ByVal Path As String) As GroupProperties
-        Dim result As GroupProperties
         Dim Guid As String = AD.ConvertPathToGuid(Path)
-        result = ADT(Of GroupProperties).GetProperties(Guid)
-        Return result
+        Return ADT(Of GroupProperties).GetProperties(Guid)
     End Function
 
     Public Sub Delete(ByVal Guid As String)

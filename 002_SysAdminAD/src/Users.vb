@@ -28,14 +28,11 @@ Public Class Users
         Return Value.Replace("\", "\5c").Replace("*", "\2a").Replace("(", "\28").Replace(")", "\29").Replace(ChrW(0), "\00")
     End Function
     Public Function List(Value As String, Sort As String) As List(Of UsersListItem)
-        Dim result As New List(Of UsersListItem)
-        result = ADT(Of UsersListItem).List(Value, Sort)
+        Dim result As List(Of UsersListItem) = ADT(Of UsersListItem).List(Value, Sort)
 
         For i = 0 To result.Count - 1
-            Dim tmp As New UsersListItem
-            tmp = result(i)
+            Dim tmp As UsersListItem = result(i)
             tmp.UserAccount = GetUserAccountControl(tmp.UserAccountInt)
-            result(i) = tmp
         Next
 
         Return result
@@ -69,8 +66,7 @@ Public Class Users
         ' Every attribute below is written on each call, including ones left empty in user, so
         ' pass a complete object such as one from Detail with the changes applied. OldUser is read
         ' before any write so it holds the memberships to compare against.
-        Dim OldUser As New UserProperties
-        OldUser = Detail(Guid)
+        Dim OldUser As UserProperties = Detail(Guid)
 
         'DisplayName
         AD.InvokeSet(Guid, "displayName", user.DisplayName)
