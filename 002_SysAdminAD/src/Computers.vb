@@ -181,11 +181,7 @@ Public Class Computers
     ''' </summary>
     Public Function CheckStatus(ByVal DNS As String) As String
         Try
-            Dim IP As IPHostEntry
-            IP = System.Net.Dns.GetHostEntry(DNS)
-            Dim ips() As IPAddress
-            ips = IP.AddressList
-            Return ips(0).ToString
+            Return System.Net.Dns.GetHostEntry(DNS).AddressList(0).ToString
         Catch
             Return Nothing
         End Try

@@ -41,8 +41,7 @@ Public Class Containers
             searcher.Filter = "(objectCategory=" & objectCategory & ")"
             ' OneLevel returns only direct children, not the whole subtree.
             searcher.SearchScope = SearchScope.OneLevel
-            Dim Field As String = "CN"
-            searcher.Sort = New SortOption(Field, SortDirection.Ascending)
+            searcher.Sort = New SortOption("CN", SortDirection.Ascending)
             Dim found As SearchResult
             For Each found In searcher.FindAll()
                 Dim item As New ContainersListItem
