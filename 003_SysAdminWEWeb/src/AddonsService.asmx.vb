@@ -105,8 +105,7 @@ Public Class AddonsService
                 End Using
             End Using
             'Load XML from file
-            Dim pXDocumentMenu As New XDocument
-            pXDocumentMenu = XDocument.Parse(ConfigFileContent)
+            Dim pXDocumentMenu As XDocument = XDocument.Parse(ConfigFileContent)
             'Select all addons within section
             For Each EachAddon In (From AddonSection In pXDocumentMenu.Descendants(Section) From AddonItem In AddonSection.Elements("AddOn") Select AddonItem)
                 Try
@@ -143,8 +142,7 @@ Public Class AddonsService
                 End Using
             End Using
             'Load XML from file
-            Dim pXDocumentMenu As New XDocument
-            pXDocumentMenu = XDocument.Parse(ConfigFileContent)
+            Dim pXDocumentMenu As XDocument = XDocument.Parse(ConfigFileContent)
             'Select all addons within section
             Dim Addons = From AddonSection In pXDocumentMenu.Descendants(Section) From AddonItem In AddonSection.Elements("AddOn") Select AddonItem
 
@@ -179,8 +177,7 @@ Public Class AddonsService
             Case AddonTypes.Reports : FileName = "Reports.xml"
         End Select
         'Load addons LIST from remote Web-site
-        Dim pXDocumentAddons As New XDocument
-        pXDocumentAddons = XDocument.Load(System.Configuration.ConfigurationManager.AppSettings("AddonGallery") & FileName)
+        Dim pXDocumentAddons As XDocument = XDocument.Load(System.Configuration.ConfigurationManager.AppSettings("AddonGallery") & FileName)
         Return pXDocumentAddons.ToString
     End Function
 
@@ -222,30 +219,17 @@ Public Class AddonsService
                 End Using
             End Using
             'Load XML from file
-            Dim pXDocumentMenu As New XDocument
-            pXDocumentMenu = XDocument.Parse(ConfigFileContent)
+            Dim pXDocumentMenu As XDocument = XDocument.Parse(ConfigFileContent)
             'Create items
             Dim pXElement As New XElement("AddOn")
 
-            Dim pXAttributeAuthor As XAttribute
-            Dim pXAttributeName As XAttribute
-            Dim pXAttributeDescription As XAttribute
-            Dim pXAttributeDisabled As XAttribute
-            Dim pXAttributeAssembly As XAttribute
-            Dim pXAttributeVersion As XAttribute
             'Set Values 
-            pXAttributeName = New XAttribute("Name", Addon.Name)
-            pXElement.Add(pXAttributeName)
-            pXAttributeDescription = New XAttribute("Description", Addon.Description)
-            pXElement.Add(pXAttributeDescription)
-            pXAttributeAssembly = New XAttribute("Assembly", Addon.Assembly)
-            pXElement.Add(pXAttributeAssembly)
-            pXAttributeDisabled = New XAttribute("Disabled", False)
-            pXElement.Add(pXAttributeDisabled)
-            pXAttributeVersion = New XAttribute("Version", Addon.Version)
-            pXElement.Add(pXAttributeVersion)
-            pXAttributeAuthor = New XAttribute("Author", Addon.Author)
-            pXElement.Add(pXAttributeAuthor)
+            pXElement.Add(New XAttribute("Name", Addon.Name))
+            pXElement.Add(New XAttribute("Description", Addon.Description))
+            pXElement.Add(New XAttribute("Assembly", Addon.Assembly))
+            pXElement.Add(New XAttribute("Disabled", False))
+            pXElement.Add(New XAttribute("Version", Addon.Version))
+            pXElement.Add(New XAttribute("Author", Addon.Author))
             'Add to main location
             pXDocumentMenu.Root.Element(Addon.Section).Add(pXElement)
             'Save
@@ -267,8 +251,7 @@ Public Class AddonsService
                 End Using
             End Using
             'Load XML from file
-            Dim pXDocumentAdministrators As New XDocument
-            pXDocumentAdministrators = XDocument.Parse(ConfigFileContent)
+            Dim pXDocumentAdministrators As XDocument = XDocument.Parse(ConfigFileContent)
 
             Dim pXElementAdministrator As New XElement("Administrator")
             'If account is not from same domain then add domain name
@@ -278,8 +261,7 @@ Public Class AddonsService
                 Username = cDomain & Username
             End If
 
-            Dim pXAttributeName As New XAttribute("Name", Username.ToLower)
-            pXElementAdministrator.Add(pXAttributeName)
+            pXElementAdministrator.Add(New XAttribute("Name", Username.ToLower))
             'Add to main location
             pXDocumentAdministrators.Root.Add(pXElementAdministrator)
             'Save
@@ -301,8 +283,7 @@ Public Class AddonsService
                 End Using
             End Using
             'Load XML from file
-            Dim pXDocumentAdministrators As New XDocument
-            pXDocumentAdministrators = XDocument.Parse(ConfigFileContent)
+            Dim pXDocumentAdministrators As XDocument = XDocument.Parse(ConfigFileContent)
 
             'Walk a copy: removing an administrator ends a walk over the file itself
             For Each pXElement In pXDocumentAdministrators.Root.Elements.ToList
@@ -332,8 +313,7 @@ Public Class AddonsService
                 End Using
             End Using
             'Load XML from file
-            Dim pXDocumentAdministrators As New XDocument
-            pXDocumentAdministrators = XDocument.Parse(ConfigFileContent)
+            Dim pXDocumentAdministrators As XDocument = XDocument.Parse(ConfigFileContent)
 
             For Each pXElement In pXDocumentAdministrators.Root.Elements
                 result.Add(pXElement.Attribute("Name").Value.ToLower)
