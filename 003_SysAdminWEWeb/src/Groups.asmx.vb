@@ -55,7 +55,6 @@ Public Class GroupsService
         Dim GroupsCount As Integer
         If Authentication.IsValid(Context.User) Then
            If IsNothing(Context.Cache("GroupsCount" & Value)) Then
-                Dim Groups As New Groups
                 GroupsCount = ADT(Of GroupsListItem).Count(Value)
                 Context.Cache("GroupsCount" & Value) = GroupsCount
             Else

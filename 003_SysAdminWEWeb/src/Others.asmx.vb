@@ -80,7 +80,6 @@ Public Class ComputersService
         Dim Property_Object As New ListItem
         If Authentication.IsValid(Context.User) Then
             If IsNothing(Context.Cache("ComputersCount" & Value)) Then
-                Dim Computers As New Computers
                 ComputersCount = ADT(Of ComputersListItem).Count(Value)
                 Context.Cache("ComputersCount" & Value) = ComputersCount
             Else

@@ -66,7 +66,6 @@ Public Class UsersService
 
         If Authentication.IsValid(Context.User) Then
             If IsNothing(Context.Cache("UsersCount" & Value)) Then
-                Dim Users As New Users
                 UsersCount = ADT(Of UsersListItem).Count(Value)
                 Context.Cache("UsersCount" & Value) = UsersCount
             Else
