@@ -1,4 +1,3 @@
-Imports System.Net
 Imports System.DirectoryServices
 Imports Microsoft.Win32
 
